@@ -340,11 +340,12 @@ Partial Public Class SudokuTablet
 
     ''' <summary>
     ''' Returning True makes these keys reach KeyDown instead of being treated as dialog keys.
-    ''' keyData includes modifier bits, so only the plain keys match here, and combinations go
-    ''' to the base decision.
+    ''' keyData includes modifier bits: the Control bit is masked off so that the Ctrl jumps
+    ''' match too (Mono moves the focus on them otherwise), and Shift or Alt combinations go to
+    ''' the base decision.
     ''' </summary>
     Protected Overrides Function IsInputKey(ByVal keyData As System.Windows.Forms.Keys) As Boolean
-        Select Case keyData
+        Select Case keyData And Not Keys.Control
             Case Keys.Left, Keys.Right, Keys.Down, Keys.Up, Keys.Home, Keys.End
                 Return True
             Case Else

@@ -82,6 +82,7 @@ Public Class SudokuTabletTests
         Assert.Equal("CLabel0011", CursorAt())
         myTablet.Down(Keys.Shift Or Keys.Right)
         Assert.Equal("CLabel0011", CursorAt())
+        Assert.True(myTablet.TakesKey(Keys.Control Or Keys.Right))
         myTablet.Down(Keys.Control Or Keys.Right)
         Assert.Equal("CLabel0212", CursorAt())
         myTablet.Down(Keys.Control Or Keys.Down)

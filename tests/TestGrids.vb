@@ -54,6 +54,10 @@ Friend Module TestGrids
             OnKeyDown(New KeyEventArgs(keyData))
         End Sub
 
+        Public Function TakesKey(ByVal keyData As Keys) As Boolean
+            Return IsInputKey(keyData)
+        End Function
+
         Public Sub SetFocus(ByVal hasFocus As Boolean)
             If hasFocus Then
                 OnGotFocus(EventArgs.Empty)
