@@ -368,6 +368,10 @@ Partial Public Class SudokuTablet
                 ' into this control's field.
                 myField = value
                 UpdateLabels()
+                ' UpdateLabels paints over the cursor, which a focused control shows.
+                If Me.Focused Then
+                    SetActiveLabel()
+                End If
             End If
         End Set
         Get

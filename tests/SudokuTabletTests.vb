@@ -144,5 +144,10 @@ Public Class SudokuTabletTests
         Assert.Equal(SystemColors.ControlDark, Cell("CLabel0001").BackColor)
         Assert.Equal("3", Cell("CLabel2222").Text)
         Assert.Equal(SystemColors.Control, Cell("CLabel2222").BackColor)
+        ' A focused control keeps its cursor shown.
+        myTablet.Focus()
+        myTablet.Down(Keys.Right)
+        myTablet.Field = New SudokuField
+        Assert.Equal("CLabel0001", CursorAt())
     End Sub
 End Class
