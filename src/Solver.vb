@@ -135,8 +135,8 @@ Public Class Solver
             For i As Byte = 1 To 9
                 ' IsSet covers the row, column and 3x3 box, so only values that keep the grid
                 ' valid are placed.
-                If Not myField.IsSet(coord, CByte(i)) Then
-                    myField(coord) = CByte(i)
+                If Not myField.IsSet(coord, i) Then
+                    myField(coord) = i
                     TryNextField(coord)
                     ' Resetting to 0 clears this value's guard flags before the next value is
                     ' tried. When the search finishes or is cancelled, only the fixed cells

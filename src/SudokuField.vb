@@ -86,7 +86,7 @@ Public Class SudokuField
     Public Sub SetFixed()
         Dim coord As Coordinate
         Do
-            IsFixed(coord) = CBool(FieldValue(coord) > 0)
+            IsFixed(coord) = FieldValue(coord) > 0
 
             ' MoveForward does nothing on the last cell, so the end test must come before it
             ' or the loop never stops.
@@ -129,11 +129,9 @@ Public Class SudokuField
     Public ReadOnly Property HasFixedFields() As Boolean
         Get
             Dim setFlags As IEnumerator
-            Dim itemValue As Boolean
             setFlags = myIsFixed.GetEnumerator()
             While setFlags.MoveNext()
-                itemValue = CBool(setFlags.Current)
-                If itemValue Then
+                If CBool(setFlags.Current) Then
                     Return True
                 End If
             End While

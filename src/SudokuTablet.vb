@@ -49,8 +49,7 @@ Partial Public Class SudokuTablet
         Return "CLabel" & coord.OuterRow.ToString() & coord.OuterColumn.ToString() & coord.InnerRow.ToString() & coord.InnerColumn.ToString()
     End Function
     Private Function LabelNameCoordinate(ByVal lbl As Label) As SudokuField.Coordinate
-        Dim Retval As New SudokuField.Coordinate(Byte.Parse(CStr(lbl.Name.Chars(6))), Byte.Parse(CStr(lbl.Name.Chars(7))), Byte.Parse(CStr(lbl.Name.Chars(8))), Byte.Parse(CStr(lbl.Name.Chars(9))))
-        Return Retval
+        Return New SudokuField.Coordinate(Byte.Parse(CStr(lbl.Name.Chars(6))), Byte.Parse(CStr(lbl.Name.Chars(7))), Byte.Parse(CStr(lbl.Name.Chars(8))), Byte.Parse(CStr(lbl.Name.Chars(9))))
     End Function
     Private Function InnerTableName(ByVal coord As SudokuField.Coordinate) As String
         Return "CInnerTable" & coord.OuterRow.ToString() & coord.OuterColumn.ToString()
@@ -58,7 +57,7 @@ Partial Public Class SudokuTablet
     Private Function GetLabel(ByVal coord As SudokuField.Coordinate) As Label
         ' Both lookups go by control name, so the names given in the Load handler must match
         ' these functions.
-        Return CType(CType(COuterTable.Controls(InnerTableName(coord)), TableLayoutPanel).Controls(LabelName(coord)), Label)
+        Return CType(COuterTable.Controls(InnerTableName(coord)).Controls(LabelName(coord)), Label)
     End Function
     Private Sub SetActiveLabel()
         SetActiveLabel(GetLabel(myCoordinate))
