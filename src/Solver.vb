@@ -95,7 +95,7 @@ Public Class Solver
             Dim newSolution As SudokuField = myField.Clone()
             mySolutions.Add(newSolution)
             ' Return a new solution each second (approximately)
-            If (Now - myLastTime).Ticks >= 1E+07 Then
+            If (Now - myLastTime).Ticks >= TimeSpan.TicksPerSecond Then
                 ' The percentage is always 0. ProgressChanged turns the user state back into a
                 ' SolutionFound event.
                 myWorker.ReportProgress(0, New SolutionFoundEventArgs( _
@@ -132,7 +132,7 @@ Public Class Solver
             ' value is not set twice in any row, column or quadrant. By
             ' doing so, it prevents that the step to the next iteration
             ' is executed for no reason.
-            For i As Byte = 1 To 9
+            For i As Byte = 1 To SudokuField.MaxValue
                 ' IsSet covers the row, column and 3x3 box, so only values that keep the grid
                 ' valid are placed.
                 If Not myField.IsSet(coord, i) Then

@@ -179,9 +179,9 @@ Partial Public Class SudokuTablet
             .Dock = DockStyle.Fill
             .Location = New Point(0, 0)
             .CellBorderStyle = TableLayoutPanelCellBorderStyle.Outset
-            .ColumnCount = 3
-            .RowCount = 3
-            For Index As Integer = 0 To 2
+            .ColumnCount = SudokuField.Dimension
+            .RowCount = SudokuField.Dimension
+            For Index As Integer = 0 To SudokuField.MaxCoordinate
                 ' Three equal percentage styles give three equal rows and columns.
                 .ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 0.33333334F))
                 .RowStyles.Add(New RowStyle(SizeType.Percent, 0.33333334F))
@@ -192,25 +192,25 @@ Partial Public Class SudokuTablet
         ' One coordinate is reused. Each loop sets its own component before a name is built,
         ' so every name gets all four indexes current.
         Dim coord As New SudokuField.Coordinate
-        For OuterRow As Byte = 0 To 2
+        For OuterRow As Byte = 0 To SudokuField.MaxCoordinate
             coord.OuterRow = OuterRow
-            For OuterColumn As Byte = 0 To 2
+            For OuterColumn As Byte = 0 To SudokuField.MaxCoordinate
                 coord.OuterColumn = OuterColumn
                 Dim CInnerTable As New TableLayoutPanel
                 With CInnerTable
                     .Name = InnerTableName(coord)
-                    .RowCount = 3
-                    .ColumnCount = 3
-                    For Index As Integer = 0 To 2
+                    .RowCount = SudokuField.Dimension
+                    .ColumnCount = SudokuField.Dimension
+                    For Index As Integer = 0 To SudokuField.MaxCoordinate
                         .ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 0.33333334F))
                         .RowStyles.Add(New RowStyle(SizeType.Percent, 0.33333334F))
                     Next
                     .CellBorderStyle = TableLayoutPanelCellBorderStyle.Inset
                     .Margin = New Padding(0)
                     .Dock = DockStyle.Fill
-                    For InnerRow As Byte = 0 To 2
+                    For InnerRow As Byte = 0 To SudokuField.MaxCoordinate
                         coord.InnerRow = InnerRow
-                        For InnerColumn As Byte = 0 To 2
+                        For InnerColumn As Byte = 0 To SudokuField.MaxCoordinate
                             coord.InnerColumn = InnerColumn
                             Dim Lbl As New Label
                             With Lbl
@@ -318,7 +318,7 @@ Partial Public Class SudokuTablet
             Dim Val As Byte
             ' A single parsed character is 0 to 9, and 0 was handled above, so Val is 1 to 9
             ' inside this branch.
-            If Byte.TryParse(e.KeyChar.ToString(), Val) AndAlso Val <= 9 Then
+            If Byte.TryParse(e.KeyChar.ToString(), Val) AndAlso Val <= SudokuField.MaxValue Then
                 ' Checked here so the user gets a beep instead of the FieldValue setter
                 ' throwing. The cell's own current value counts too, so retyping the digit
                 ' already in the cell also beeps.
@@ -329,7 +329,7 @@ Partial Public Class SudokuTablet
                     ' On the last cell MoveForward does nothing, so the cursor stays there.
                     MoveNext()
                 End If
-            ElseIf e.KeyChar = ChrW(8) Then
+            ElseIf e.KeyChar = ControlChars.Back Then
                 MoveBack()
             Else
                 Beep()
