@@ -128,10 +128,10 @@ Public Class SudokuField
     ''' </summary>
     Public ReadOnly Property HasFixedFields() As Boolean
         Get
-            Dim setFlags As IEnumerator
-            setFlags = myIsFixed.GetEnumerator()
-            While setFlags.MoveNext()
-                If CBool(setFlags.Current) Then
+            Dim fixedFlags As IEnumerator
+            fixedFlags = myIsFixed.GetEnumerator()
+            While fixedFlags.MoveNext()
+                If CBool(fixedFlags.Current) Then
                     Return True
                 End If
             End While
@@ -162,17 +162,17 @@ Public Class SudokuField
     ''' </summary>
     Public Overrides Function ToString() As String
         Dim coord As New Coordinate
-        Dim setFields As New System.Text.StringBuilder
+        Dim gridText As New System.Text.StringBuilder
 
         While True
             ' A line break goes before every row except the first.
             If coord.IsAtLeftEnd And Not coord.IsAtStart Then
-                setFields.Append(vbCrLf)
+                gridText.Append(vbCrLf)
             End If
             If FieldValue(coord) = 0 Then
-                setFields.Append("-"c)
+                gridText.Append("-"c)
             Else
-                setFields.Append(FieldValue(coord).ToString())
+                gridText.Append(FieldValue(coord).ToString())
             End If
             If coord.IsAtEnd Then
                 Exit While
@@ -180,7 +180,7 @@ Public Class SudokuField
                 coord.MoveForward()
             End If
         End While
-        Return setFields.ToString()
+        Return gridText.ToString()
     End Function
     ''' <summary>
     ''' Value type, so assignment copies and moving a copy never moves the original. The default

@@ -26,8 +26,8 @@ Partial Public Class SudokuTablet
     Private Sub SetActiveLabel(ByVal selectedLabel As Label)
         ' Assumes the outer table holds only inner tables and those hold only labels, because
         ' For Each casts every child.
-        For Each OTable As TableLayoutPanel In COuterTable.Controls
-            For Each Lbl As Label In OTable.Controls
+        For Each InnerTable As TableLayoutPanel In COuterTable.Controls
+            For Each Lbl As Label In InnerTable.Controls
                 If Lbl Is selectedLabel Then
                     Lbl.BackColor = SystemColors.Highlight
                     Lbl.ForeColor = SystemColors.HighlightText
